@@ -513,8 +513,8 @@ Public Class UniUpdater
             Exit Sub
         End If
 
-        ' drivename ends in "\", so for "E:\" this gives "E:\firmware.bin".
-        founddelfile2 = drivename + founddelfile
+        ' For "E:\" this gives "E:\firmware.bin"; a root without a trailing separator gets one.
+        founddelfile2 = System.IO.Path.Combine(drivename, founddelfile)
         ' Cleared so the next device starts with no file found.
         founddelfile = ""
 
@@ -542,6 +542,7 @@ Public Class UniUpdater
         My.Computer.FileSystem.DeleteFile(founddelfile2)
 
         pathnameString = System.IO.Path.GetFileName(foundcopyfile)
+        drivenameString = drivename
 
         Print(11)
 
@@ -558,12 +559,12 @@ Public Class UniUpdater
         End Try
 
         Try
-            Using f As New System.IO.FileStream(drivename + System.IO.Path.GetFileName(foundcopyfile), IO.FileMode.Create, IO.FileAccess.Write)
+            Using f As New System.IO.FileStream(System.IO.Path.Combine(drivename, System.IO.Path.GetFileName(foundcopyfile)), IO.FileMode.Create, IO.FileAccess.Write)
                 f.Write(buf, 0, size)
                 f.Close()
             End Using
         Catch ex As AccessViolationException
-            errfilename = drivename + System.IO.Path.GetFileName(foundcopyfile)
+            errfilename = System.IO.Path.Combine(drivename, System.IO.Path.GetFileName(foundcopyfile))
             Print(14)   'could not write on target now
         End Try
         Print(12)
