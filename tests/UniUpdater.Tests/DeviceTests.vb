@@ -8,7 +8,7 @@ Public Class DeviceTests
     Const DBT_DEVICEREMOVECOMPLETE As Integer = &H8004
 
     Private ReadOnly work As String = Path.Combine(Path.GetTempPath(), "uu-" + Guid.NewGuid().ToString("N"))
-    Private ReadOnly stick As String = work + "-stick"
+    Private ReadOnly stick As String = Path.Combine(work, "stick")
     Private ReadOnly image As Byte() = {1, 2, 3, 4, 5}
     Private ReadOnly startFolder As String = Environment.CurrentDirectory
 
@@ -26,13 +26,6 @@ Public Class DeviceTests
             Directory.Delete(work, True)
         End Try
     End Sub
-
-    Friend Shared Function Run(command As String, arguments As String) As Integer
-        Using p As Process = Process.Start(New ProcessStartInfo(command, arguments) With {.UseShellExecute = False})
-            p.WaitForExit()
-            Return p.ExitCode
-        End Using
-    End Function
 
     ' What Windows sends the form when a device comes or goes, handed to its WndProc.
     Private Shared Sub Notify(form As Form, wParam As Integer)
@@ -106,7 +99,6 @@ Public Class DeviceTests
         File.WriteAllBytes(Path.Combine(work, "firmware.bin"), {9, 9, 9})
         Using program As Process = OutOfProcess.Start(work)
             Try
-                OutOfProcess.WindowId()
                 Assert.Equal(0, Run("mono", OutOfProcess.Beside("UsbStick.exe") + " insert " + stick + " " + Path.Combine(work, "firmware.bin")))
                 Assert.True(program.WaitForExit(30000), "the program did not end")
                 Assert.Equal({"firmware.bin"}, StickFiles())
