@@ -20,11 +20,8 @@ Public Class DeviceTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Environment.CurrentDirectory = startFolder
-        Try
-            If Directory.Exists(stick) Then Run("umount", stick)
-        Finally
-            Directory.Delete(work, True)
-        End Try
+        If Directory.Exists(stick) Then Run("umount", stick)
+        Directory.Delete(work, True)
     End Sub
 
     ' What Windows sends the form when a device comes or goes, handed to its WndProc.
