@@ -428,6 +428,18 @@ Public Class UniUpdater
                     Button1.BackColor = Color.Red
                 End If
 
+            Case 14
+                If Lang = "EN" Then
+                    MsgBox(errfilename + " write error!")      '"Copy Write Failure"
+                Else
+                    MsgBox(errfilename + " Schreibfehler!")      '"Copy Write Failure"
+                End If
+                If MonoLang Then
+                    Button2.BackColor = Color.Red
+                Else
+                    Button1.BackColor = Color.Red
+                End If
+
         End Select
 
         ' Selecting the last item scrolls the list to the newest line. With an empty list this
@@ -520,6 +532,8 @@ Public Class UniUpdater
 
         ' Compare reads founddelfile2 and foundcopyfile, so both must be set before this call.
         Compare()   'test if old firmware is equal to new firmware
+        ' A read error in Compare has been shown (message 13), and the drive is left as it is.
+        If lastmsgID = 13 Then Exit Sub
 
         If equal Then
             ' Reset so the next device is not taken as up to date without a new comparison.
@@ -539,7 +553,13 @@ Public Class UniUpdater
         Print(10)
         ' The old file is deleted before the new one is written. The new file keeps the local
         ' image's name, so the drive ends up without a file named firmware.bin.
-        My.Computer.FileSystem.DeleteFile(founddelfile2)
+        Try
+            My.Computer.FileSystem.DeleteFile(founddelfile2)
+        Catch ex As Exception
+            errfilename = founddelfile2
+            Print(14)   'could not delete on target, e.g. a write-protected drive
+            Exit Sub
+        End Try
 
         pathnameString = System.IO.Path.GetFileName(foundcopyfile)
         drivenameString = drivename
@@ -553,9 +573,10 @@ Public Class UniUpdater
                 f.Read(buf, 0, size)
                 f.Close()
             End Using
-        Catch ex As AccessViolationException
+        Catch ex As Exception
             errfilename = foundcopyfile
             Print(13)
+            Exit Sub
         End Try
 
         Try
@@ -563,9 +584,10 @@ Public Class UniUpdater
                 f.Write(buf, 0, size)
                 f.Close()
             End Using
-        Catch ex As AccessViolationException
+        Catch ex As Exception
             errfilename = System.IO.Path.Combine(drivename, System.IO.Path.GetFileName(foundcopyfile))
             Print(14)   'could not write on target now
+            Exit Sub
         End Try
         Print(12)
 
@@ -585,7 +607,7 @@ Public Class UniUpdater
                 f.Read(oldbuf, 0, oldsize)
                 f.Close()
             End Using
-        Catch ex As AccessViolationException
+        Catch ex As Exception
             errfilename = founddelfile2
             Print(13)
         End Try
@@ -596,7 +618,7 @@ Public Class UniUpdater
                 f.Read(loadbuf, 0, loadsize)
                 f.Close()
             End Using
-        Catch ex As AccessViolationException
+        Catch ex As Exception
             errfilename = foundcopyfile
             Print(13)
         End Try

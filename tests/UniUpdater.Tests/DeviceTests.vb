@@ -30,12 +30,30 @@ Public Class DeviceTests
         form.WindowTarget.OnMessage(m)
     End Sub
 
-    Private Sub Plug(form As Form, firmware As Byte())
+    ' remount, such as "ro" or "size=8k", is applied once firmware.bin is on the stick.
+    Private Sub Plug(form As Form, firmware As Byte(), Optional remount As String = Nothing)
         Directory.CreateDirectory(stick)
         Assert.Equal(0, Run("mount", "-t tmpfs /dev/usb-test " + stick))
         If firmware IsNot Nothing Then File.WriteAllBytes(Path.Combine(stick, "firmware.bin"), firmware)
+        If remount IsNot Nothing Then Assert.Equal(0, Run("mount", "-o remount," + remount + " " + stick))
         Notify(form, DBT_DEVICEARRIVAL)
     End Sub
+
+    ' Runs the step and answers each message box that it opens with OK, as the user would; returns their number.
+    Private Shared Function MessageBoxesDuring(stepToRun As Action) As Integer
+        Dim boxes As Integer = 0
+        Using answer As New System.Windows.Forms.Timer With {.Interval = 100}
+            AddHandler answer.Tick, Sub()
+                                        For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) TypeOf f IsNot Global.UniUpdater.UniUpdater).ToArray()
+                                            box.Close()
+                                            boxes += 1
+                                        Next
+                                    End Sub
+            answer.Start()
+            stepToRun()
+        End Using
+        Return boxes
+    End Function
 
     Private Function StickFiles() As String()
         Return Directory.GetFiles(stick).Select(AddressOf Path.GetFileName).ToArray()
@@ -74,6 +92,32 @@ Public Class DeviceTests
             Assert.Contains("*** Oops! No firmware.bin on " + stick, lines)
             Assert.Equal(FormTests.Prompt, lines.Last())
             Assert.Equal(Color.Red, form.Controls("Button1").BackColor)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LockedLocalImageIsAReadErrorAndTheStickKeepsItsFirmware()
+        Using form As Form = FormTests.StartedForm(),
+              locked As New FileStream(Path.Combine(work, "opti_ug_v2.bin"), FileMode.Open, FileAccess.Read, FileShare.None)
+            Assert.Equal(1, MessageBoxesDuring(Sub() Plug(form, {9, 9, 9})))
+            Assert.Equal({"firmware.bin"}, StickFiles())
+            Assert.DoesNotContain("*** all done.  Enjoy the new firmware!", FormTests.Lines(form))
+            Assert.Equal(Color.Red, form.Controls("Button1").BackColor)
+        End Using
+    End Sub
+
+    ' A write-protected stick refuses the delete of firmware.bin, a full one the new image.
+    <Fact>
+    Public Sub WriteErrorOnTheStickIsShownAndNotTakenForSuccess()
+        File.WriteAllBytes(Path.Combine(work, "opti_ug_v2.bin"), New Byte(65535) {})
+        Using form As Form = FormTests.StartedForm()
+            For Each remount As String In {"ro", "size=8k"}
+                Assert.Equal(1, MessageBoxesDuring(Sub() Plug(form, {9, 9, 9}, remount)))
+                Assert.DoesNotContain("*** all done.  Enjoy the new firmware!", FormTests.Lines(form))
+                Assert.Equal(Color.Red, form.Controls("Button1").BackColor)
+                Assert.Equal(0, Run("umount", stick))
+                Notify(form, DBT_DEVICEREMOVECOMPLETE)
+            Next
         End Using
     End Sub
 
