@@ -623,8 +623,9 @@ Public Class UniUpdater
             Print(13)
         End Try
 
-        equal = True
-        For i As Integer = 0 To loadsize
+        ' Files of different lengths are never equal; the loop compares the loadsize bytes read.
+        equal = (oldsize = loadsize)
+        For i As Integer = 0 To loadsize - 1
             If oldbuf(i) <> loadbuf(i) Then
                 equal = False
             End If
