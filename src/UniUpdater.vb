@@ -77,16 +77,14 @@ Public Class UniUpdater
         If msg.Msg = WM_DEVICECHANGE AndAlso msg.WParam = DBT_DEVICEREMOVECOMPLETE Then
             Dim allDrives_after_remove As List(Of System.IO.DriveInfo) = GetAllDrives()
 
-            For Each eachDrive As System.IO.DriveInfo In allDrives
+            For Each eachDrive As System.IO.DriveInfo In allDrives.ToArray()
                 find_driveinfo_arg = eachDrive.Name
                 If allDrives_after_remove.Find(AddressOf find_driveinfo) Is Nothing Then
                     dString = eachDrive.Name
                     Print(4)
-                    ' Removing from allDrives inside its own For Each would make the next
-                    ' iteration throw, so the loop leaves right after the first removal and each
-                    ' removal message drops at most one drive.
+                    ' The loop walks a copy of allDrives, so one removal message drops every drive
+                    ' that is gone, also when a device had several.
                     allDrives.Remove(eachDrive) ' if the drive entry was already removed, do not remove it again.
-                    Exit Sub
                 End If
             Next
 
