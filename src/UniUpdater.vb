@@ -385,11 +385,12 @@ Public Class UniUpdater
                     My.Computer.Audio.Play(My.Resources._11d, AudioPlayMode.WaitToComplete)     '"all done"
                 End If
                 ' The count and the switch back to DefLanguage happen only in production mode, so
-                ' every operator starts the next device in the default language.
-                If Prod Then
+                ' every operator starts the next device in the default language. A language switch
+                ' that shows this message again (lastmsgID 12) neither counts nor switches back.
+                If Prod AndAlso lastmsgID <> 12 Then
                     FlashCounter = FlashCounter + 1
                     If MonoLang Then
-                        Button1.Text = "EXIT                                     flashed: " + CStr(FlashCounter)
+                        Button2.Text = "EXIT                                     flashed: " + CStr(FlashCounter)
                     Else
                         If DefLanguage = "EN" Then
                             EN.BringToFront()
