@@ -505,7 +505,9 @@ Public Class UniUpdater
 
         ' <=====================================================>
         'Here I'm searching for just one specified file
-        Dim foundFiles() As System.IO.FileInfo = dirToLookFrom.GetFiles("firmware.bin")
+        ' A drive with no medium, such as an empty card reader slot, has no root folder and counts
+        ' as a drive without firmware.bin.
+        Dim foundFiles() As System.IO.FileInfo = If(dirToLookFrom.Exists, dirToLookFrom.GetFiles("firmware.bin"), New System.IO.FileInfo() {})
         For Each foundFile As System.IO.FileInfo In foundFiles
             ' Only "firmware.bin" in the drive root is searched for, so this holds that name or
             ' stays empty.
