@@ -56,9 +56,7 @@ Public Class UniUpdater
         ' On arrival every logical drive is checked, and each letter not yet in allDrives is
         ' handled as a new device.
         If msg.Msg = WM_DEVICECHANGE AndAlso msg.WParam = DBT_DEVICEARRIVAL Then
-            Dim allDrives_before_insert As String() = System.IO.Directory.GetLogicalDrives()
-
-            For Each driveletter As String In allDrives_before_insert
+            For Each driveletter As String In System.IO.Directory.GetLogicalDrives()
                 ' find_driveinfo takes only the list item, so the letter to match goes through
                 ' this field and must be set before every Find call.
                 find_driveinfo_arg = driveletter
