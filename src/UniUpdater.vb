@@ -17,7 +17,7 @@ Public Class UniUpdater
     Dim buttondevice As Boolean = True
     ''' <summary>
     ''' Selects the product: "UG", "BEC", "MON", "INNO" or "CVS" set the label and the image file
-    ''' pattern in Form1_Load.
+    ''' pattern in UniUpdater_Load.
     ''' </summary>
     Dim devname As String = "UG"
     Dim DefLanguage As String = "EN"
@@ -89,7 +89,7 @@ Public Class UniUpdater
         End If
     End Sub
 
-    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub UniUpdater_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         ' CVS devices need no held button, so they get prompt 2 instead of prompt 1.
         If devname = "CVS" Then
