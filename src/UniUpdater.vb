@@ -29,8 +29,8 @@ Public Class UniUpdater
     Dim founddelfile As String
     Dim founddelfile2 As String
     Dim foundcopyfile As String
-    Dim sString As String
-    Dim dString As String
+    Dim newdriveString As String
+    Dim removeddriveString As String
     Dim lastmsgID As Integer = 0
     Dim find_driveinfo_arg As String
     Dim searched4copyfile As Boolean = False
@@ -61,7 +61,7 @@ Public Class UniUpdater
                 ' this field and must be set before every Find call.
                 find_driveinfo_arg = driveletter
                 If allDrives.Find(AddressOf find_driveinfo) Is Nothing Then   'look for just inserted driveletter
-                    sString = driveletter
+                    newdriveString = driveletter
                     Print(3)
                     ' The drive is recorded before Processing runs, so a later arrival message
                     ' does not treat the same letter as new again.
@@ -78,7 +78,7 @@ Public Class UniUpdater
             For Each eachDrive As System.IO.DriveInfo In allDrives.ToArray()
                 find_driveinfo_arg = eachDrive.Name
                 If allDrives_after_remove.Find(AddressOf find_driveinfo) Is Nothing Then
-                    dString = eachDrive.Name
+                    removeddriveString = eachDrive.Name
                     Print(4)
                     ' The loop walks a copy of allDrives, so one removal message drops every drive
                     ' that is gone, also when a device had several.
@@ -238,23 +238,23 @@ Public Class UniUpdater
 
             Case 3
                 If Lang = "EN" Then
-                    ListBox1.Items.Add("Device found as new drive " + sString)
+                    ListBox1.Items.Add("Device found as new drive " + newdriveString)
                     Me.Update()
                     My.Computer.Audio.Play(My.Resources._3e, AudioPlayMode.WaitToComplete)        '"Device found as new drive Z:\"
                 Else
-                    ListBox1.Items.Add("Gerät gefunden als neues Laufwerk " + sString)
+                    ListBox1.Items.Add("Gerät gefunden als neues Laufwerk " + newdriveString)
                     Me.Update()
                     My.Computer.Audio.Play(My.Resources._3d, AudioPlayMode.WaitToComplete)        '"Device found as new drive Z:\"
                 End If
 
             Case 4
                 If Lang = "EN" Then
-                    ListBox1.Items.Add("   (" + dString + " removed)")
+                    ListBox1.Items.Add("   (" + removeddriveString + " removed)")
                     Me.Update()
 
                     My.Computer.Audio.Play(My.Resources._4e, AudioPlayMode.WaitToComplete)        '"Device removed
                 Else
-                    ListBox1.Items.Add("   (" + dString + " entfernt)")
+                    ListBox1.Items.Add("   (" + removeddriveString + " entfernt)")
                     Me.Update()
                     My.Computer.Audio.Play(My.Resources._4d, AudioPlayMode.WaitToComplete)        '"Device removed
                 End If
