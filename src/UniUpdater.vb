@@ -27,7 +27,7 @@ Public Class UniUpdater
     Dim drivename As String
     Dim loadfilname As String
     Dim founddelfile As String
-    Dim founddelfile2 As String
+    Dim founddelpath As String
     Dim foundcopyfile As String
     Dim newdriveString As String
     Dim removeddriveString As String
@@ -525,11 +525,11 @@ Public Class UniUpdater
         End If
 
         ' For "E:\" this gives "E:\firmware.bin"; a root without a trailing separator gets one.
-        founddelfile2 = System.IO.Path.Combine(drivename, founddelfile)
+        founddelpath = System.IO.Path.Combine(drivename, founddelfile)
         ' Cleared so the next device starts with no file found.
         founddelfile = ""
 
-        ' Compare reads founddelfile2 and foundcopyfile, so both must be set before this call.
+        ' Compare reads founddelpath and foundcopyfile, so both must be set before this call.
         Compare()   'test if old firmware is equal to new firmware
         ' A read error in Compare has been shown (message 13), and the drive is left as it is.
         If lastmsgID = 13 Then Exit Sub
@@ -553,9 +553,9 @@ Public Class UniUpdater
         ' The old file is deleted before the new one is written. The new file keeps the local
         ' image's name, so the drive ends up without a file named firmware.bin.
         Try
-            My.Computer.FileSystem.DeleteFile(founddelfile2)
+            My.Computer.FileSystem.DeleteFile(founddelpath)
         Catch ex As Exception
-            errfilename = founddelfile2
+            errfilename = founddelpath
             Print(14)   'could not delete on target, e.g. a write-protected drive
             Exit Sub
         End Try
@@ -601,13 +601,13 @@ Public Class UniUpdater
 
         Try
 
-            Using f As New System.IO.FileStream(founddelfile2, IO.FileMode.Open, IO.FileAccess.Read)
+            Using f As New System.IO.FileStream(founddelpath, IO.FileMode.Open, IO.FileAccess.Read)
                 oldsize = f.Length
                 f.Read(oldbuf, 0, oldsize)
                 f.Close()
             End Using
         Catch ex As Exception
-            errfilename = founddelfile2
+            errfilename = founddelpath
             Print(13)
         End Try
 
